@@ -711,6 +711,7 @@ Public Class Theatre_THAjaxRequest
 
                             htmlBuilder.AppendLine("<td style='vertical-align:top;white-space: initial;word-break:break-all;width:1% !important'><table style='width: 100%;box-sizing:border-box;margin-top: 0px;padding:0px' cellspacing='0' cellpadding='0' class='CommonTable'>")
                             htmlBuilder.AppendLine("<tr><td style='white-space: initial' class='subheads''>Surgeon(s)</td></tr>")
+                            k = 0
 
                             If tb.Select("EmpType='SR' and SurgenType='CHEIFSURG' AND TB_SLNO ='" & dRow("TbSlno") & "'").Count > 0 Then
 
@@ -813,6 +814,7 @@ Public Class Theatre_THAjaxRequest
                             htmlBuilder.AppendLine("<td  style='vertical-align:top;white-space:initial;word-break:break-all;'><table  style='width: 100%;box-sizing:border-box;margin-top: 0px;padding:0px' cellspacing='0' cellpadding='0' class='CommonTable'>")
 
                             htmlBuilder.AppendLine("<tr><td class='subheads'>Anaesthesiologist(s)</td></tr>")
+                            k = 0
                             If tb.Select("EmpType='AN' and SurgenType like '%ANAS%' AND TB_SLNO ='" & dRow("TbSlno") & "'").Count > 0 Then
 
                                 tb1 = New DataTable
@@ -864,6 +866,7 @@ Public Class Theatre_THAjaxRequest
                             htmlBuilder.AppendLine("<td style='vertical-align:top;white-space :initial;word-break:break-all;'><table  style='width: 100%;box-sizing:border-box;margin-top: 0px;padding:0px' cellspacing='0' cellpadding='0' class='CommonTable'>")
 
                             htmlBuilder.AppendLine("<tr><td class='subheads'>Nurse(s)</td></tr>")
+                            k = 0
                             If tb.Select("EmpType='SN' AND TB_SLNO ='" & dRow("TbSlno") & "'").Count > 0 Then
 
                                 tb1 = New DataTable
@@ -974,8 +977,8 @@ Public Class Theatre_THAjaxRequest
                                 k = 0
                                 For j = 0 To tb1.Rows.Count - 1
 
-                                    k = k + 1
                                     If Not IsDBNull(tb1.Rows(j)("ICC_DESC")) Then
+                                        k = k + 1
 
                                         htmlBuilder.AppendLine("<tr>")
 
