@@ -129,9 +129,9 @@ Public Class Theatre_THAjaxRequest
                     End If
 
                     If Not IsDBNull(dRow("SRC_ECLAIMCODE")) Then
-                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryName('" & dRow("SRC_DESC") & "','" & dRow("SR_CODE") & "','" & dRow("SRN_HOURS") & "','" & dRow("SRC_ECLAIMCODE") & "','" & SubType & "','" & SubTypeName & "','" & dRow("SRC_ALIAS") & "','" & ScriptArg(Ctrl) & "');"">" & (Regex.Replace("(" & dRow("SRC_ECLAIMCODE").ToString + ") " + dRow("SRC_DESC").ToString, SearchValue.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchValue) + "</span>", RegexOptions.IgnoreCase)) & " - <span style='color:#C0C0C1;font-style: italic;'>" & (Regex.Replace(dRow("SRC_ALIAS").ToString, SearchValue.Replace(".", "\.").Replace("'", "\'"), "<span style='color:red;'>" + HighlightText(SearchValue) + "</span>")) & "</span></a></li>")
+                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryName('" & ScriptArg(dRow("SRC_DESC").ToString) & "','" & dRow("SR_CODE") & "','" & dRow("SRN_HOURS") & "','" & dRow("SRC_ECLAIMCODE") & "','" & SubType & "','" & ScriptArg(SubTypeName) & "','" & ScriptArg(dRow("SRC_ALIAS").ToString) & "','" & ScriptArg(Ctrl) & "');"">" & (Regex.Replace("(" & dRow("SRC_ECLAIMCODE").ToString + ") " + dRow("SRC_DESC").ToString, Regex.Escape(SearchValue), "<span style='color:red'>" + HighlightText(SearchValue) + "</span>", RegexOptions.IgnoreCase)) & " - <span style='color:#C0C0C1;font-style: italic;'>" & (Regex.Replace(dRow("SRC_ALIAS").ToString, Regex.Escape(SearchValue), "<span style='color:red;'>" + HighlightText(SearchValue) + "</span>")) & "</span></a></li>")
                     Else
-                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryName('" & dRow("SRC_DESC") & "','" & dRow("SR_CODE") & "','" & dRow("SRN_HOURS") & "','" & dRow("SRC_ECLAIMCODE") & "','" & SubType & "','" & SubTypeName & "','" & dRow("SRC_ALIAS") & "','" & ScriptArg(Ctrl) & "');"">" & (Regex.Replace("" & dRow("SRC_DESC").ToString, SearchValue.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchValue) + "</span>", RegexOptions.IgnoreCase)) & " - <span style='color:#C0C0C1;font-style: italic;'>" & (Regex.Replace(dRow("SRC_ALIAS").ToString, SearchValue.Replace(".", "\.").Replace("'", "\'"), "<span style='color:red;'>" + HighlightText(SearchValue) + "</span>")) & "</span></a></li>")
+                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryName('" & ScriptArg(dRow("SRC_DESC").ToString) & "','" & dRow("SR_CODE") & "','" & dRow("SRN_HOURS") & "','" & dRow("SRC_ECLAIMCODE") & "','" & SubType & "','" & ScriptArg(SubTypeName) & "','" & ScriptArg(dRow("SRC_ALIAS").ToString) & "','" & ScriptArg(Ctrl) & "');"">" & (Regex.Replace("" & dRow("SRC_DESC").ToString, Regex.Escape(SearchValue), "<span style='color:red'>" + HighlightText(SearchValue) + "</span>", RegexOptions.IgnoreCase)) & " - <span style='color:#C0C0C1;font-style: italic;'>" & (Regex.Replace(dRow("SRC_ALIAS").ToString, Regex.Escape(SearchValue), "<span style='color:red;'>" + HighlightText(SearchValue) + "</span>")) & "</span></a></li>")
                     End If
                 Next
                 strBuilder.AppendLine("</Ul>")
@@ -160,7 +160,7 @@ Public Class Theatre_THAjaxRequest
             If objDatatable.Rows.Count > 0 Then
                 objStringBuilder.AppendLine("<Ul>")
                 For Each row As DataRow In objDatatable.Rows
-                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertStores('" & row("ST_CODE") & "','" & row("PSC_DESC") & "');"">" & (Regex.Replace(row("PSC_DESC").ToString, Searchval.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Searchval) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertStores('" & row("ST_CODE") & "','" & ScriptArg(row("PSC_DESC").ToString) & "');"">" & (Regex.Replace(row("PSC_DESC").ToString, Regex.Escape(Searchval), "<span style='color:red'>" + HighlightText(Searchval) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 objStringBuilder.AppendLine("</Ul>")
             Else
@@ -214,9 +214,9 @@ Public Class Theatre_THAjaxRequest
                 objStringBuilder.AppendLine("<Ul>")
                 For Each row As DataRow In objDatatable.Rows
                     If Not IsNothing(Request("Ctrl")) Then
-                        objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTheater('" & row("TH_CODE") & "','" & row("THC_DESC") & "','" & ScriptArg(Request("Ctrl")) & "');"">" & (Regex.Replace(row("THC_DESC").ToString, SearchValue.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchValue) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                        objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTheater('" & row("TH_CODE") & "','" & ScriptArg(row("THC_DESC").ToString) & "','" & ScriptArg(Request("Ctrl")) & "');"">" & (Regex.Replace(row("THC_DESC").ToString, Regex.Escape(SearchValue), "<span style='color:red'>" + HighlightText(SearchValue) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                     Else
-                        objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTheater('" & row("TH_CODE") & "','" & row("THC_DESC") & "');"">" & (Regex.Replace(row("THC_DESC").ToString, SearchValue.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchValue) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                        objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTheater('" & row("TH_CODE") & "','" & ScriptArg(row("THC_DESC").ToString) & "');"">" & (Regex.Replace(row("THC_DESC").ToString, Regex.Escape(SearchValue), "<span style='color:red'>" + HighlightText(SearchValue) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                     End If
                 Next
                 objStringBuilder.AppendLine("</Ul>")
@@ -249,7 +249,7 @@ Public Class Theatre_THAjaxRequest
             If objDatatable.Rows.Count > 0 Then
                 objStringBuilder.AppendLine("<Ul>")
                 For Each row As DataRow In objDatatable.Rows
-                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTheaterTable('" & row("OT_CODE") & "','" & row("OTC_DESC") & "','" & row("TH_CODE") & "','" & row("THC_DESC") & "');"">" & (Regex.Replace(row("OTC_DESC").ToString, SearchV.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchV) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTheaterTable('" & row("OT_CODE") & "','" & ScriptArg(row("OTC_DESC").ToString) & "','" & row("TH_CODE") & "','" & ScriptArg(row("THC_DESC").ToString) & "');"">" & (Regex.Replace(row("OTC_DESC").ToString, Regex.Escape(SearchV), "<span style='color:red'>" + HighlightText(SearchV) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 objStringBuilder.AppendLine("</Ul>")
             Else
@@ -275,9 +275,9 @@ Public Class Theatre_THAjaxRequest
                 strBuilder.AppendLine("<Ul>")
                 For Each dRow As DataRow In tb.Rows
                     If DocType = "S" Then
-                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgenDoctor('" & dRow("DOC_NAME").Replace("'", "\'") & "','" & dRow("DO_CODE") & "','" & dRow("SPECIALITY").Replace("'", "\'") & "','" & ScriptArg(Control) & "');"">" & (Regex.Replace(dRow("DOC_NAME").ToString, SearchVal.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgenDoctor('" & dRow("DOC_NAME").Replace("'", "\'") & "','" & dRow("DO_CODE") & "','" & dRow("SPECIALITY").Replace("'", "\'") & "','" & ScriptArg(Control) & "');"">" & (Regex.Replace(dRow("DOC_NAME").ToString, Regex.Escape(SearchVal), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                     Else
-                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertAnaesDoctor('" & dRow("DOC_NAME").Replace("'", "\'") & "','" & dRow("DO_CODE") & "','" & dRow("SPECIALITY").Replace("'", "\'") & "','" & ScriptArg(Control) & "');"">" & (Regex.Replace(dRow("DOC_NAME").ToString, SearchVal.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertAnaesDoctor('" & dRow("DOC_NAME").Replace("'", "\'") & "','" & dRow("DO_CODE") & "','" & dRow("SPECIALITY").Replace("'", "\'") & "','" & ScriptArg(Control) & "');"">" & (Regex.Replace(dRow("DOC_NAME").ToString, Regex.Escape(SearchVal), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                     End If
 
                 Next
@@ -304,7 +304,7 @@ Public Class Theatre_THAjaxRequest
             If tb.Rows.Count > 0 Then
                 strBuilder.AppendLine("<Ul>")
                 For Each dRow As DataRow In tb.Rows
-                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertRoomCategory('" & dRow("RCC_DESC").ToString & "','" & dRow("RC_CODE") & "');"">" & (Regex.Replace(dRow("RCC_DESC").ToString, SearchVal.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchVal.ToString) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertRoomCategory('" & ScriptArg(dRow("RCC_DESC").ToString) & "','" & dRow("RC_CODE") & "');"">" & (Regex.Replace(dRow("RCC_DESC").ToString, Regex.Escape(SearchVal), "<span style='color:red'>" + HighlightText(SearchVal.ToString) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 strBuilder.AppendLine("</Ul>")
             Else
@@ -329,7 +329,7 @@ Public Class Theatre_THAjaxRequest
             If tb.Rows.Count > 0 Then
                 strBuilder.AppendLine("<Ul>")
                 For Each dRow As DataRow In tb.Rows
-                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertNurse('" & dRow("NR_NAME").Replace("'", "\'") & "','" & dRow("NR_SLNO") & "','" & ScriptArg(NurseType) & "');"">" & (Regex.Replace(dRow("NR_NAME").ToString, SearchVal.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertNurse('" & dRow("NR_NAME").Replace("'", "\'") & "','" & dRow("NR_SLNO") & "','" & ScriptArg(NurseType) & "');"">" & (Regex.Replace(dRow("NR_NAME").ToString, Regex.Escape(SearchVal), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 strBuilder.AppendLine("</Ul>")
             Else
@@ -353,7 +353,7 @@ Public Class Theatre_THAjaxRequest
             If tb.Rows.Count > 0 Then
                 strBuilder.AppendLine("<Ul>")
                 For Each dRow As DataRow In tb.Rows
-                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertOtherStaff('" & dRow("USERNAME").Replace("'", "\'") & "','" & dRow("US_CODE") & "');"">" & (Regex.Replace(dRow("USERNAME").ToString, SearchVal.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertOtherStaff('" & dRow("USERNAME").Replace("'", "\'") & "','" & dRow("US_CODE") & "');"">" & (Regex.Replace(dRow("USERNAME").ToString, Regex.Escape(SearchVal), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 strBuilder.AppendLine("</Ul>")
             Else
@@ -377,7 +377,7 @@ Public Class Theatre_THAjaxRequest
             If tb.Rows.Count > 0 Then
                 strBuilder.AppendLine("<Ul>")
                 For Each dRow As DataRow In tb.Rows
-                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertEquipments('" & dRow("EQ_NAME").Replace("'", "\'") & "','" & dRow("EQ_CODE") & "','" & dRow("EQ_TYPE").Replace("'", "\'") & "');"">" & (Regex.Replace(dRow("EQ_NAME").ToString, SearchVal.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertEquipments('" & dRow("EQ_NAME").Replace("'", "\'") & "','" & dRow("EQ_CODE") & "','" & dRow("EQ_TYPE").Replace("'", "\'") & "');"">" & (Regex.Replace(dRow("EQ_NAME").ToString, Regex.Escape(SearchVal), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 strBuilder.AppendLine("</Ul>")
             Else
@@ -516,12 +516,12 @@ Public Class Theatre_THAjaxRequest
             tb.AcceptChanges()
             Dim Filterqry As String = ""
             If Word.Trim.Length > 0 Then
-                Filterqry = "[Speciality] like '%" & Word & "%'"
+                Filterqry = "[Speciality] like '%" & Word.Replace("'", "''") & "%'"
             End If
             If tb.Select(Filterqry).Count > 0 Then
                 strBuilder.AppendLine("<Ul>")
                 For Each dRow As DataRow In tb.Select(Filterqry).CopyToDataTable.Rows
-                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSpecilaity('" & dRow("Speciality").Replace("'", "\'") & "','" & dRow("SpecialityCode") & "','" & ScriptArg(Request("CtrlId")) & "','" & ScriptArg(Request("HidCtrlId")) & "','" & ScriptArg(Request("SurgType")) & "');"">" & (Regex.Replace(dRow("Speciality").ToString, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSpecilaity('" & dRow("Speciality").Replace("'", "\'") & "','" & dRow("SpecialityCode") & "','" & ScriptArg(Request("CtrlId")) & "','" & ScriptArg(Request("HidCtrlId")) & "','" & ScriptArg(Request("SurgType")) & "');"">" & (Regex.Replace(dRow("Speciality").ToString, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 strBuilder.AppendLine("</Ul>")
             Else
@@ -562,15 +562,15 @@ Public Class Theatre_THAjaxRequest
                     If Not IsDBNull(dRow("insstatus")) Then
                         If dRow("insstatus") = "Y" Then
                             If dRow("ApprovalReq") = "Y" Then
-                                strBuilder.AppendLine("<li style ='background-color :rgb(193,171,255) ;'><a href=""javascript:void(0)"" onclick=""javascript:InsertProcedures('" & dRow("PDC_DESC").Replace("'", "\'") & "','" & dRow("PD_CODE") & "','" & dRow("PDC_HOUR") & "','" & dRow("PDC_MINHOUR") & "','" & dRow("Rate") & "','" & dRow("EQUIPMENT") & "','" & dRow("Rate1") & "','" & dRow("Discper") & "','" & dRow("copayper") & "','" & RateEdit & "','" & dRow("insstatus") & "','" & dRow("taxdesc") & "' , '" & dRow("TAXPER") & "', '" & dRow("TAXCODE") & "' , '" & dRow("SRN_TAXSPLITPER") & "');"">" & (Regex.Replace(dRow("PDC_DESC").ToString, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & IIf(String.IsNullOrEmpty(CptCode), "", "<span style='color:gray'> (" & (Regex.Replace(CptCode, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & ")</span>") & "</a></li>")
+                                strBuilder.AppendLine("<li style ='background-color :rgb(193,171,255) ;'><a href=""javascript:void(0)"" onclick=""javascript:InsertProcedures('" & dRow("PDC_DESC").Replace("'", "\'") & "','" & dRow("PD_CODE") & "','" & dRow("PDC_HOUR") & "','" & dRow("PDC_MINHOUR") & "','" & dRow("Rate") & "','" & dRow("EQUIPMENT") & "','" & dRow("Rate1") & "','" & dRow("Discper") & "','" & dRow("copayper") & "','" & RateEdit & "','" & dRow("insstatus") & "','" & dRow("taxdesc") & "' , '" & dRow("TAXPER") & "', '" & dRow("TAXCODE") & "' , '" & dRow("SRN_TAXSPLITPER") & "');"">" & (Regex.Replace(dRow("PDC_DESC").ToString, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & IIf(String.IsNullOrEmpty(CptCode), "", "<span style='color:gray'> (" & (Regex.Replace(CptCode, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & ")</span>") & "</a></li>")
                             Else
-                                strBuilder.AppendLine("<li style ='background-color :rgb(255,193,171) ;'><a href=""javascript:void(0)"" onclick=""javascript:InsertProcedures('" & dRow("PDC_DESC").Replace("'", "\'") & "','" & dRow("PD_CODE") & "','" & dRow("PDC_HOUR") & "','" & dRow("PDC_MINHOUR") & "','" & dRow("Rate") & "','" & dRow("EQUIPMENT") & "','" & dRow("Rate1") & "','" & dRow("Discper") & "','" & dRow("copayper") & "','" & RateEdit & "','" & dRow("insstatus") & "','" & dRow("taxdesc") & "' , '" & dRow("TAXPER") & "', '" & dRow("TAXCODE") & "' , '" & dRow("SRN_TAXSPLITPER") & "');"">" & (Regex.Replace(dRow("PDC_DESC").ToString, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & IIf(String.IsNullOrEmpty(CptCode), "", "<span style='color:gray'> (" & (Regex.Replace(CptCode, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & ")</span>") & "</a></li>")
+                                strBuilder.AppendLine("<li style ='background-color :rgb(255,193,171) ;'><a href=""javascript:void(0)"" onclick=""javascript:InsertProcedures('" & dRow("PDC_DESC").Replace("'", "\'") & "','" & dRow("PD_CODE") & "','" & dRow("PDC_HOUR") & "','" & dRow("PDC_MINHOUR") & "','" & dRow("Rate") & "','" & dRow("EQUIPMENT") & "','" & dRow("Rate1") & "','" & dRow("Discper") & "','" & dRow("copayper") & "','" & RateEdit & "','" & dRow("insstatus") & "','" & dRow("taxdesc") & "' , '" & dRow("TAXPER") & "', '" & dRow("TAXCODE") & "' , '" & dRow("SRN_TAXSPLITPER") & "');"">" & (Regex.Replace(dRow("PDC_DESC").ToString, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & IIf(String.IsNullOrEmpty(CptCode), "", "<span style='color:gray'> (" & (Regex.Replace(CptCode, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & ")</span>") & "</a></li>")
                             End If
                         Else
-                            strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertProcedures('" & dRow("PDC_DESC").Replace("'", "\'") & "','" & dRow("PD_CODE") & "','" & dRow("PDC_HOUR") & "','" & dRow("PDC_MINHOUR") & "','" & dRow("Rate") & "','" & dRow("EQUIPMENT") & "','" & dRow("Rate1") & "','" & dRow("Discper") & "','" & dRow("copayper") & "','" & RateEdit & "','" & dRow("insstatus") & "','" & dRow("taxdesc") & "' , '" & dRow("TAXPER") & "', '" & dRow("TAXCODE") & "' , '" & dRow("SRN_TAXSPLITPER") & "');"">" & (Regex.Replace(dRow("PDC_DESC").ToString, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & IIf(String.IsNullOrEmpty(CptCode), "", "<span style='color:gray'> (" & (Regex.Replace(CptCode, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & ")</span>") & "</a></li>")
+                            strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertProcedures('" & dRow("PDC_DESC").Replace("'", "\'") & "','" & dRow("PD_CODE") & "','" & dRow("PDC_HOUR") & "','" & dRow("PDC_MINHOUR") & "','" & dRow("Rate") & "','" & dRow("EQUIPMENT") & "','" & dRow("Rate1") & "','" & dRow("Discper") & "','" & dRow("copayper") & "','" & RateEdit & "','" & dRow("insstatus") & "','" & dRow("taxdesc") & "' , '" & dRow("TAXPER") & "', '" & dRow("TAXCODE") & "' , '" & dRow("SRN_TAXSPLITPER") & "');"">" & (Regex.Replace(dRow("PDC_DESC").ToString, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & IIf(String.IsNullOrEmpty(CptCode), "", "<span style='color:gray'> (" & (Regex.Replace(CptCode, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & ")</span>") & "</a></li>")
                         End If
                     Else
-                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertProcedures('" & dRow("PDC_DESC").Replace("'", "\'") & "','" & dRow("PD_CODE") & "','" & dRow("PDC_HOUR") & "','" & dRow("PDC_MINHOUR") & "','" & dRow("Rate") & "','" & dRow("EQUIPMENT") & "','" & dRow("Rate1") & "','" & dRow("Discper") & "','" & dRow("copayper") & "','" & RateEdit & "','" & dRow("insstatus") & "','" & dRow("taxdesc") & "' , '" & dRow("TAXPER") & "', '" & dRow("TAXCODE") & "' , '" & dRow("SRN_TAXSPLITPER") & "');"">" & (Regex.Replace(dRow("PDC_DESC").ToString, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & IIf(String.IsNullOrEmpty(CptCode), "", "<span style='color:gray'> (" & (Regex.Replace(CptCode, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & ")</span>") & "</a></li>")
+                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertProcedures('" & dRow("PDC_DESC").Replace("'", "\'") & "','" & dRow("PD_CODE") & "','" & dRow("PDC_HOUR") & "','" & dRow("PDC_MINHOUR") & "','" & dRow("Rate") & "','" & dRow("EQUIPMENT") & "','" & dRow("Rate1") & "','" & dRow("Discper") & "','" & dRow("copayper") & "','" & RateEdit & "','" & dRow("insstatus") & "','" & dRow("taxdesc") & "' , '" & dRow("TAXPER") & "', '" & dRow("TAXCODE") & "' , '" & dRow("SRN_TAXSPLITPER") & "');"">" & (Regex.Replace(dRow("PDC_DESC").ToString, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & IIf(String.IsNullOrEmpty(CptCode), "", "<span style='color:gray'> (" & (Regex.Replace(CptCode, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & ")</span>") & "</a></li>")
                     End If
                 Next
                 strBuilder.AppendLine("</Ul>")
@@ -596,7 +596,7 @@ Public Class Theatre_THAjaxRequest
 
 
                 For Each dRow As DataRow In tb.Rows
-                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertDiagnosis('" & dRow("ICC_DESC").Replace("'", "\'") & "','" & dRow("IC_CODE") & "','" & dRow("ICC_VERSION") & "','" & ScriptArg(txtid) & "');"">" & (Regex.Replace(dRow("ICC_DESC").ToString, sWord.Replace(".", "\."), "<span style='color:red'>" + HighlightText(sWord) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertDiagnosis('" & dRow("ICC_DESC").Replace("'", "\'") & "','" & dRow("IC_CODE") & "','" & dRow("ICC_VERSION") & "','" & ScriptArg(txtid) & "');"">" & (Regex.Replace(dRow("ICC_DESC").ToString, Regex.Escape(sWord), "<span style='color:red'>" + HighlightText(sWord) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
             Else
                 strBuilder.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
@@ -691,19 +691,19 @@ Public Class Theatre_THAjaxRequest
 
                         htmlBuilder.AppendLine("<td style='white-space: initial;width:10% !important'>" & dRow("PatientNo") & "</td>")
 
-                        htmlBuilder.AppendLine("<td style='white-space: initial;width:10% !important' >" & dRow("PatientName") & " " & dRow("Sex") & "/" & dRow("Age") & "</td>")
+                        htmlBuilder.AppendLine("<td style='white-space: initial;width:10% !important' >" & Server.HtmlEncode(dRow("PatientName").ToString) & " " & dRow("Sex") & "/" & dRow("Age") & "</td>")
 
                         htmlBuilder.AppendLine("<td style='white-space: initial;width:15% !important' >" & dRow("Surgery") & "</td>")
 
                         htmlBuilder.AppendLine("<td style='white-space: initial;width:10% !important' >" & dRow("AnesthesiaType") & "</td>")
 
-                        htmlBuilder.AppendLine("<td style='white-space: initial;width:20% !important' >" & dRow("Remarks") & "</td>")
+                        htmlBuilder.AppendLine("<td style='white-space: initial;width:20% !important' >" & Server.HtmlEncode(dRow("Remarks").ToString) & "</td>")
                         htmlBuilder.AppendLine("<td style='white-space: initial;width:10% !important' >" & dRow("SurgeryType") & "</td>")
 
                         htmlBuilder.AppendLine("</tr>")
 
-                        htmlBuilder.AppendLine("<tr>")
                         If Not IsNothing(tb) And checked = "1" Then
+                            htmlBuilder.AppendLine("<tr>")
                             htmlBuilder.AppendLine("<td style='display:none;white-space: initial'></td>")
                             htmlBuilder.AppendLine("<td style='display:none;white-space: initial'></td>")
                             htmlBuilder.AppendLine("<td style='display:none;white-space: initial'></td>")
@@ -1078,7 +1078,7 @@ Public Class Theatre_THAjaxRequest
                             strBuilder.AppendLine("			<table class='CommonTable' cellpadding='0' cellspacing='0' style='width:100%;margin-top: 0px;'>")
                             strBuilder.AppendLine("				<tbody>      ")
                             strBuilder.AppendLine("					<tr><td>Patient</td>  ")
-                            strBuilder.AppendLine("						<td class='LValue'>" & dRow("PT_NO") & ",   " & dRow("PTC_TITLE") & "." & dRow("PTC_PTNAME") & ", ")
+                            strBuilder.AppendLine("						<td class='LValue'>" & dRow("PT_NO") & ",   " & dRow("PTC_TITLE") & "." & Server.HtmlEncode(dRow("PTC_PTNAME").ToString) & ", ")
                             strBuilder.AppendLine(dRow("PTC_SEX") & "/ " & dRow("PTN_YEARAGE") & "Y " & dRow("PTN_MONTHAGE") & "M " & dRow("PTN_DAYAGE") & "D </td>")
                             strBuilder.AppendLine("					</tr>                                               ")
                             strBuilder.AppendLine("					<tr> <td>Surgery</td>                                                ")
@@ -1102,7 +1102,7 @@ Public Class Theatre_THAjaxRequest
                         strBuilder.AppendLine("		<tr>                                                           ")
                         strBuilder.AppendLine("		<td> <div class='AskDiv'>Do you want to add this doctor ? <input type='button' id=btnYes Class='NewButton' Value='Yes' style='width:60px'/>")
                         strBuilder.AppendLine("            <input type='button' Class='NewButton' id='btnNo'  Value='No' style='width:60px; margin-left:5px;'/> </div>")
-                        strBuilder.AppendLine("		<td>                                                           ")
+                        strBuilder.AppendLine("		</td>                                                          ")
                         strBuilder.AppendLine("		</tr>                                                           ")
                         strBuilder.AppendLine("        </tbody></table>")
                         strBuilder.AppendLine("</div>")
@@ -1145,7 +1145,7 @@ Public Class Theatre_THAjaxRequest
                             strBuilder.AppendLine("			<table class='CommonTable' cellpadding='0' cellspacing='0' style='width:100%;margin-top: 0px;'>")
                             strBuilder.AppendLine("				<tbody>      ")
                             strBuilder.AppendLine("					<tr><td>Patient</td>  ")
-                            strBuilder.AppendLine("						<td class='LValue'>" & dRow("PT_NO") & ",   " & dRow("PTC_TITLE") & "." & dRow("PTC_PTNAME") & ", ")
+                            strBuilder.AppendLine("						<td class='LValue'>" & dRow("PT_NO") & ",   " & dRow("PTC_TITLE") & "." & Server.HtmlEncode(dRow("PTC_PTNAME").ToString) & ", ")
                             strBuilder.AppendLine(dRow("PTC_SEX") & "/ " & dRow("PTN_YEARAGE") & "Y " & dRow("PTN_MONTHAGE") & "M " & dRow("PTN_DAYAGE") & "D </td>")
                             strBuilder.AppendLine("					</tr>                                               ")
                             strBuilder.AppendLine("					<tr> <td>Surgery</td>                                                ")
@@ -1169,7 +1169,7 @@ Public Class Theatre_THAjaxRequest
                         strBuilder.AppendLine("		<tr>                                                           ")
                         strBuilder.AppendLine("		<td> <div class='AskDiv'>Do you want to add this anaesthesiologist ? <input type='button' id=btnYes Class='NewButton' Value='Yes' style='width:60px'/>")
                         strBuilder.AppendLine("            <input type='button' Class='NewButton' id='btnNo'  Value='No' style='width:60px; margin-left:5px;'/> </div>")
-                        strBuilder.AppendLine("		<td>                                                           ")
+                        strBuilder.AppendLine("		</td>                                                          ")
                         strBuilder.AppendLine("		</tr>                                                           ")
                         strBuilder.AppendLine("        </tbody></table>")
                         strBuilder.AppendLine("</div>")
@@ -1215,7 +1215,7 @@ Public Class Theatre_THAjaxRequest
                             strBuilder.AppendLine("			<table class='CommonTable' cellpadding='0' cellspacing='0' style='width:100%;margin-top: 0px;'>")
                             strBuilder.AppendLine("				<tbody>      ")
                             strBuilder.AppendLine("					<tr><td>Patient</td>  ")
-                            strBuilder.AppendLine("						<td class='LValue'>" & dRow("PT_NO") & ",   " & dRow("PTC_TITLE") & "." & dRow("PTC_PTNAME") & ", ")
+                            strBuilder.AppendLine("						<td class='LValue'>" & dRow("PT_NO") & ",   " & dRow("PTC_TITLE") & "." & Server.HtmlEncode(dRow("PTC_PTNAME").ToString) & ", ")
                             strBuilder.AppendLine(dRow("PTC_SEX") & "/ " & dRow("PTN_YEARAGE") & "Y " & dRow("PTN_MONTHAGE") & "M " & dRow("PTN_DAYAGE") & "D </td>")
                             strBuilder.AppendLine("					</tr>                                               ")
                             strBuilder.AppendLine("					<tr> <td>Surgery</td>                                                ")
@@ -1248,7 +1248,7 @@ Public Class Theatre_THAjaxRequest
                         strBuilder.AppendLine("		<tr>                                                           ")
                         strBuilder.AppendLine("		<td> <div class='AskDiv'>Do you want to add this scrub nurse ? <input type='button' id=btnYes Class='NewButton' Value='Yes' style='width:60px'/>")
                         strBuilder.AppendLine("            <input type='button' Class='NewButton' id='btnNo'  Value='No' style='width:60px; margin-left:5px;'/> </div>")
-                        strBuilder.AppendLine("		<td>                                                           ")
+                        strBuilder.AppendLine("		</td>                                                          ")
                         strBuilder.AppendLine("		</tr>                                                           ")
                         strBuilder.AppendLine("        </tbody></table>")
                         strBuilder.AppendLine("</div>")
@@ -1292,7 +1292,7 @@ Public Class Theatre_THAjaxRequest
                             strBuilder.AppendLine("			<table class='CommonTable' cellpadding='0' cellspacing='0' style='width:100%;margin-top: 0px;'>")
                             strBuilder.AppendLine("				<tbody>      ")
                             strBuilder.AppendLine("					<tr><td>Patient</td>  ")
-                            strBuilder.AppendLine("						<td class='LValue'>" & dRow("PT_NO") & ",   " & dRow("PTC_TITLE") & "." & dRow("PTC_PTNAME") & ", ")
+                            strBuilder.AppendLine("						<td class='LValue'>" & dRow("PT_NO") & ",   " & dRow("PTC_TITLE") & "." & Server.HtmlEncode(dRow("PTC_PTNAME").ToString) & ", ")
                             strBuilder.AppendLine(dRow("PTC_SEX") & "/ " & dRow("PTN_YEARAGE") & "Y " & dRow("PTN_MONTHAGE") & "M " & dRow("PTN_DAYAGE") & "D </td>")
                             strBuilder.AppendLine("					</tr>                                               ")
                             strBuilder.AppendLine("					<tr> <td>Surgery</td>                                                ")
@@ -1325,7 +1325,7 @@ Public Class Theatre_THAjaxRequest
                         strBuilder.AppendLine("		<tr>                                                           ")
                         strBuilder.AppendLine("		<td> <div class='AskDiv'>Do you want to add this Circulatory Nurse ? <input type='button' id=btnYes Class='NewButton' Value='Yes' style='width:60px'/>")
                         strBuilder.AppendLine("            <input type='button' Class='NewButton' id='btnNo'  Value='No' style='width:60px; margin-left:5px;'/> </div>")
-                        strBuilder.AppendLine("		<td>                                                           ")
+                        strBuilder.AppendLine("		</td>                                                          ")
                         strBuilder.AppendLine("		</tr>                                                           ")
                         strBuilder.AppendLine("        </tbody></table>")
                         strBuilder.AppendLine("</div>")
@@ -1370,7 +1370,7 @@ Public Class Theatre_THAjaxRequest
                             strBuilder.AppendLine("			<table class='CommonTable' cellpadding='0' cellspacing='0' style='width:100%;margin-top: 0px;'>")
                             strBuilder.AppendLine("				<tbody>      ")
                             strBuilder.AppendLine("					<tr><td>Patient</td>  ")
-                            strBuilder.AppendLine("						<td class='LValue'>" & dRow("PT_NO") & ",   " & dRow("PTC_TITLE") & "." & dRow("PTC_PTNAME") & ", ")
+                            strBuilder.AppendLine("						<td class='LValue'>" & dRow("PT_NO") & ",   " & dRow("PTC_TITLE") & "." & Server.HtmlEncode(dRow("PTC_PTNAME").ToString) & ", ")
                             strBuilder.AppendLine(dRow("PTC_SEX") & "/ " & dRow("PTN_YEARAGE") & "Y " & dRow("PTN_MONTHAGE") & "M " & dRow("PTN_DAYAGE") & "D </td>")
                             strBuilder.AppendLine("					</tr>                                               ")
                             strBuilder.AppendLine("					<tr> <td>Surgery</td>                                                ")
@@ -1394,7 +1394,7 @@ Public Class Theatre_THAjaxRequest
                         strBuilder.AppendLine("		<tr>                                                           ")
                         strBuilder.AppendLine("		<td> <div class='AskDiv'>Do you want to add this Equipment? <input type='button' id=btnYes Class='NewButton' Value='Yes' style='width:60px'/>")
                         strBuilder.AppendLine("            <input type='button' Class='NewButton' id='btnNo'  Value='No' style='width:60px; margin-left:5px;'/> </div>")
-                        strBuilder.AppendLine("		<td>                                                           ")
+                        strBuilder.AppendLine("		</td>                                                          ")
                         strBuilder.AppendLine("		</tr>                                                           ")
                         strBuilder.AppendLine("        </tbody></table>")
                         strBuilder.AppendLine("</div>")
@@ -1425,7 +1425,7 @@ Public Class Theatre_THAjaxRequest
             If objDatatable.Rows.Count > 0 Then
                 objStringBuilder.AppendLine("<Ul>")
                 For Each row As DataRow In objDatatable.Rows
-                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertProCategories('" & row("PC_CODE") & "','" & row("PCC_DESC") & "','" & ScriptArg(Trim(sndr)) & "');"">" & (Regex.Replace(row("PCC_DESC").ToString, Searchval.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Searchval) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertProCategories('" & row("PC_CODE") & "','" & ScriptArg(row("PCC_DESC").ToString) & "','" & ScriptArg(Trim(sndr)) & "');"">" & (Regex.Replace(row("PCC_DESC").ToString, Regex.Escape(Searchval), "<span style='color:red'>" + HighlightText(Searchval) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 objStringBuilder.AppendLine("</Ul>")
             Else
@@ -1449,7 +1449,7 @@ Public Class Theatre_THAjaxRequest
             If objDatatable.Rows.Count > 0 Then
                 objStringBuilder.AppendLine("<Ul>")
                 For Each row As DataRow In objDatatable.Rows
-                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDisAuthority('" & row("DA_CODE") & "','" & row("DAC_DESC") & "','" & ScriptArg(ctrl.Trim) & "');"">" & (Regex.Replace(row("DAC_DESC").ToString, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDisAuthority('" & row("DA_CODE") & "','" & ScriptArg(row("DAC_DESC").ToString) & "','" & ScriptArg(ctrl.Trim) & "');"">" & (Regex.Replace(row("DAC_DESC").ToString, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 objStringBuilder.AppendLine("</Ul>")
             Else
@@ -1473,7 +1473,7 @@ Public Class Theatre_THAjaxRequest
             If objDatatable.Rows.Count > 0 Then
                 objStringBuilder.AppendLine("<Ul>")
                 For Each row As DataRow In objDatatable.Rows
-                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertUsers('" & row("US_CODE") & "','" & row("USC_NAME") & "');"">" & (Regex.Replace(row("USC_NAME").ToString, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertUsers('" & row("US_CODE") & "','" & ScriptArg(row("USC_NAME").ToString) & "');"">" & (Regex.Replace(row("USC_NAME").ToString, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 objStringBuilder.AppendLine("</Ul>")
             Else
@@ -1497,7 +1497,7 @@ Public Class Theatre_THAjaxRequest
             If objDatatable.Rows.Count > 0 Then
                 objStringBuilder.AppendLine("<Ul>")
                 For Each row As DataRow In objDatatable.Rows
-                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRemarks('" & row("RSC_DESC") & "');"">" & (Regex.Replace(row("RSC_DESC").ToString, Word.Replace(".", "\."), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    objStringBuilder.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRemarks('" & ScriptArg(row("RSC_DESC").ToString) & "');"">" & (Regex.Replace(row("RSC_DESC").ToString, Regex.Escape(Word), "<span style='color:red'>" + HighlightText(Word) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 objStringBuilder.AppendLine("</Ul>")
             Else
@@ -1525,9 +1525,9 @@ Public Class Theatre_THAjaxRequest
                 strBuilder.AppendLine("<Ul>")
                 For Each dRow As DataRow In tb.Rows
                     If Txid <> "" Then
-                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertAnaesDoctor('" & dRow("DOC_NAME").Replace("'", "\'") & "','" & dRow("DO_CODE") & "','" & dRow("SPECIALITY").Replace("'", "\'") & "','" & ScriptArg(Txid) & "');"">" & (Regex.Replace(dRow("DOC_NAME").ToString, SearchVal.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertAnaesDoctor('" & dRow("DOC_NAME").Replace("'", "\'") & "','" & dRow("DO_CODE") & "','" & dRow("SPECIALITY").Replace("'", "\'") & "','" & ScriptArg(Txid) & "');"">" & (Regex.Replace(dRow("DOC_NAME").ToString, Regex.Escape(SearchVal), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                     Else
-                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertAnaesDoctor('" & dRow("DOC_NAME").Replace("'", "\'") & "','" & dRow("DO_CODE") & "','" & dRow("SPECIALITY").Replace("'", "\'") & "');"">" & (Regex.Replace(dRow("DOC_NAME").ToString, SearchVal.Replace(".", "\."), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertAnaesDoctor('" & dRow("DOC_NAME").Replace("'", "\'") & "','" & dRow("DO_CODE") & "','" & dRow("SPECIALITY").Replace("'", "\'") & "');"">" & (Regex.Replace(dRow("DOC_NAME").ToString, Regex.Escape(SearchVal), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                     End If
 
                 Next
@@ -1554,7 +1554,7 @@ Public Class Theatre_THAjaxRequest
             If tb.Rows.Count > 0 Then
                 strBuilder.AppendLine("<Ul style='white-space: nowrap;'>")
                 For Each dRow As DataRow In tb.Rows
-                    strBuilder.AppendLine("<li title='" & StrConv(dRow("TXC_DESC"), VbStrConv.ProperCase) & "'><a href='javascript:void(0)' onclick=""javascript:InsertOtherTaxes('" & StrConv(dRow("TXC_DESC"), VbStrConv.ProperCase) & "','" & dRow("TX_CODE") & "','" & ScriptArg(sWord) & "','" & dRow("TXN_PURPER") & "','" & dRow("TXN_MRPPER") & "','" & dRow("TXC_FREEQTYTAX") & "','" & dRow("TXN_SALPER") & "','" & ScriptArg(controlId) & "');"">" & (Regex.Replace(IIf(Len(dRow("TXC_DESC")) > 15, Left(StrConv(Trim(dRow("TXC_DESC")), VbStrConv.ProperCase), 12) + "...", StrConv(Trim(dRow("TXC_DESC")), VbStrConv.ProperCase)), sWord.Replace(".", "\."), "<span style='color:red'>" + HighlightText(sWord) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    strBuilder.AppendLine("<li title='" & StrConv(dRow("TXC_DESC"), VbStrConv.ProperCase) & "'><a href='javascript:void(0)' onclick=""javascript:InsertOtherTaxes('" & ScriptArg(StrConv(dRow("TXC_DESC"), VbStrConv.ProperCase)) & "','" & dRow("TX_CODE") & "','" & ScriptArg(sWord) & "','" & dRow("TXN_PURPER") & "','" & dRow("TXN_MRPPER") & "','" & dRow("TXC_FREEQTYTAX") & "','" & dRow("TXN_SALPER") & "','" & ScriptArg(controlId) & "');"">" & (Regex.Replace(IIf(Len(dRow("TXC_DESC")) > 15, Left(StrConv(Trim(dRow("TXC_DESC")), VbStrConv.ProperCase), 12) + "...", StrConv(Trim(dRow("TXC_DESC")), VbStrConv.ProperCase)), Regex.Escape(sWord), "<span style='color:red'>" + HighlightText(sWord) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 strBuilder.AppendLine("</Ul>")
             Else

@@ -61,6 +61,8 @@ Public Class PageTests
     <InlineData("TH-GetSurgeryName&SurType=MJ&Word=removal&Ctrl=c", "InsertSurgeryName('Appendectomy','SR1','2.00','EC100','ST1','General Surgery','Appendix removal','c')|InsertSurgeryName('Open Cholecystectomy','SR4','3.00','','','','Gallbladder removal','c')")>
     <InlineData("TH_GetDiscountAthority&ctrl=c&Word=director", "InsertDisAuthority('DA2','Finance Director','c')|InsertDisAuthority('DA1','Medical Director','c')")>
     <InlineData("TH_Remark&Word=patient", "InsertRemarks('Patient refused')|InsertRemarks('Patient unfit for surgery')")>
+    <InlineData("TH_Remark&Word=consent", "InsertRemarks('Family\u0027s consent withdrawn')")>
+    <InlineData("TH-GetSurgeryName&SurType=MN&Word=dupuytren&Ctrl=c", "InsertSurgeryName('Dupuytren\u0027s Fasciectomy','SR5','1.00','','ST2','Hand Surgery','Dupuytren\u0027s release','c')")>
     <InlineData("TH_GetTaxes&Word=tax&controlId=c", "InsertOtherTaxes('Service Tax','TX1','tax','5.00','6.00','N','7.00','c')|InsertOtherTaxes('Value Added Tax','TX2','tax','12.00','12.00','Y','12.00','c')")>
     <InlineData("TH_GetOtherProcedures&Word=1&RcCode=RC1&schemecode=&insured=N&insno=", "InsertProcedures('Knee Arthroscopy','P1','1.50','1.00','1000.00'|InsertProcedures('Skin Graft','P3','1.00','0.50','','N',''")>
     Public Sub ListShowsItsItemsInOrder(ByVal Query As String, ByVal Expected As String)
@@ -122,7 +124,7 @@ Public Class PageTests
         Assert.DoesNotContain("Night case", All)
         Assert.DoesNotContain("Early case", All)
         Dim One = Ask(Client, "OTBookingStatus&From=10/03/2026&To=11/03/2026&Theatre=TH2&Checked=0")
-        Assert.Contains("Late case", One)
+        Assert.Contains(">Late case, Hb &lt; 10 &amp; K &gt; 5<", One)
         Assert.DoesNotContain("Theatre A", One)
         Assert.DoesNotContain("Surgeon(s)", One)
         Assert.Contains("No Booking Status Report !", Ask(Client, "OTBookingStatus&From=01/01/2026&To=02/01/2026&Theatre=&Checked=1"))

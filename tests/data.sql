@@ -27,17 +27,18 @@ INSERT INTO scheme_procedures VALUES ('SC1', 'P1', 900, 10, 20, 'Y'), ('SC1', 'P
 INSERT INTO icd_codes VALUES ('K35', 'Acute appendicitis', '10'), ('K40', 'Inguinal hernia', '10'), ('K41', 'Femoral hernia', '10'), ('S82', 'Fracture of lower leg', '10');
 INSERT INTO surgery_subtypes VALUES ('ST1', 'General Surgery'), ('ST2', 'Hand Surgery');
 INSERT INTO surgeries VALUES ('SR1', 'Appendectomy', 'MJ', 2, 'EC100', 'ST1', 'Appendix removal'), ('SR2', 'Hernia Repair', 'MJ', 1.5, 'EC200', 'ST1', 'Herniorrhaphy'),
-  ('SR3', 'Carpal Tunnel Release', 'MN', 1, NULL, 'ST2', 'CTR removal'), ('SR4', 'Open Cholecystectomy', 'MJ', 3, NULL, NULL, 'Gallbladder removal');
+  ('SR3', 'Carpal Tunnel Release', 'MN', 1, NULL, 'ST2', 'CTR removal'), ('SR4', 'Open Cholecystectomy', 'MJ', 3, NULL, NULL, 'Gallbladder removal'),
+  ('SR5', 'Dupuytren''s Fasciectomy', 'MN', 1, NULL, 'ST2', 'Dupuytren''s release');
 INSERT INTO discount_authorities VALUES ('DA1', 'Medical Director'), ('DA2', 'Finance Director'), ('DA3', 'Head Nurse');
 INSERT INTO cancel_reasons VALUES ('R1', 'Patient unfit for surgery', 'T'), ('R2', 'Surgeon unavailable', 'T'), ('R3', 'Patient unfit for dialysis', 'D'),
-  ('R4', 'Patient refused', 'T');
+  ('R4', 'Patient refused', 'T'), ('R5', 'Family''s consent withdrawn', 'T');
 INSERT INTO major_complications (maj_desc) VALUES ('Bleeding'), ('Infection'), ('Wound dehiscence');
 INSERT INTO patients VALUES ('PT1', 'Mr', 'John Doe', 'M', 45, 2, 3), ('PT2', 'Mrs', 'Jane Roe', 'F', 38, 0, 10), ('PT3', 'Ms', 'Mary Major', 'F', 60, 1, 1);
 -- 1 and 2 overlap; 3 ends the range on its last evening; 4 and 5 lie just outside 10-11 March.
 INSERT INTO theatre_bookings (th_code, pt_no, sr_code, tbd_date, tbd_enddate, tbc_anaesthesia, tbc_remarks, tbc_approvalstatus) VALUES
   ('TH1', 'PT1', 'SR1', '2026-03-10 09:00', '2026-03-10 11:00', 'General', 'First case', 'P'),
   ('TH1', 'PT2', 'SR2', '2026-03-10 10:00', '2026-03-10 11:30', 'Spinal', 'Second case', 'P'),
-  ('TH2', 'PT3', 'SR3', '2026-03-11 20:00', '2026-03-11 21:00', 'Local', 'Late case', 'N'),
+  ('TH2', 'PT3', 'SR3', '2026-03-11 20:00', '2026-03-11 21:00', 'Local', 'Late case, Hb < 10 & K > 5', 'N'),
   ('TH1', 'PT3', 'SR1', '2026-03-09 22:00', '2026-03-10 09:30', 'General', 'Night case', 'A'),
   ('TH2', 'PT1', 'SR2', '2026-03-12 00:00', '2026-03-12 01:00', 'General', 'Early case', 'P');
 INSERT INTO booking_crew VALUES (1, 'SR', 'CHEIFSURG', 'D1', NULL, NULL, NULL), (1, 'SR', 'ASTSURG01', 'D2', NULL, NULL, NULL),
