@@ -616,17 +616,13 @@ Public Class Theatre_THAjaxRequest
         Dim dtStatus As New DataTable
         Dim htmlBuilder As New StringBuilder
         Dim theatreBLL As New TheaterBLL
-        Dim From As DateTime
         Dim startDate As DateTime
-        Dim To1 As DateTime
         Dim endDate As DateTime
 
         Try
-            objGenFun.ConvertToDate(fromDate, From, "dd/MM/yyyy")
-            startDate = From
+            objGenFun.ConvertToDate(fromDate, startDate, "dd/MM/yyyy")
 
-            objGenFun.ConvertToDate(toDate, To1, "dd/MM/yyyy")
-            endDate = To1
+            objGenFun.ConvertToDate(toDate, endDate, "dd/MM/yyyy")
             dtStatus = New TheaterBLL().GetOTBookingStatusMainDetails(theatre, startDate, endDate)
 
 
