@@ -20,10 +20,6 @@ Public Class Theatre_THAjaxRequest
     End Function
 
     Protected Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
-        Dim SearchVal As String = ""
-        Dim sndr As String = ""
-        Dim DocType As String = ""
-        Dim SelDocCode As String = ""
         If Len(Session.Item("UserCode")) <= 0 Then
             Response.Write("Session Expired.")
             Exit Sub
@@ -297,7 +293,6 @@ Public Class Theatre_THAjaxRequest
         Dim tb As New DataTable
         Dim objBase As Cylaza.Mediware.CAS.Domain.PAssessmentBLL
         Dim strBuilder As New StringBuilder
-        Dim objTheaterBLL As New TheaterBLL
         objBase = New Cylaza.Mediware.CAS.Domain.PAssessmentBLL
         Try
             tb = objBase.GetRoomType(SearchVal, "", "")
@@ -588,7 +583,6 @@ Public Class Theatre_THAjaxRequest
     Private Sub TH_GetDiagnosis(ByVal sWord As String, ByVal txtid As String)
         Dim tb As New DataTable
         Dim strBuilder As New StringBuilder
-        Dim objBase As New Cylaza.Mediware.CAS.Domain.TheaterBLL
         Try
             tb = New TheaterBLL().GetDiagnosisForRequest(sWord.ToUpper)
             strBuilder.AppendLine("<Ul>")
@@ -615,7 +609,6 @@ Public Class Theatre_THAjaxRequest
     Private Sub TH_GetBookingStatusDetails(ByVal fromDate As String, ByVal toDate As String, ByVal theatre As String, ByVal checked As String)
         Dim dtStatus As New DataTable
         Dim htmlBuilder As New StringBuilder
-        Dim theatreBLL As New TheaterBLL
         Dim startDate As DateTime
         Dim endDate As DateTime
 
@@ -665,7 +658,6 @@ Public Class Theatre_THAjaxRequest
                     htmlBuilder.AppendLine("<td style='display:none;white-space: initial'></td><td style='display:none;white-space: initial'></td><td style='display:none;white-space: initial'></td><td style='display:none;white-space: initial'></td><td style='display:none;white-space: initial'></td><td style='display:none;white-space: initial'></td><td style='display:none;white-space: initial'></td><td style='display:none;white-space: initial'></td>")
                     htmlBuilder.AppendLine("</tr>")
                     tb = New DataTable
-                    Dim tb1slno As DataTable = New DataTable
                     Dim k As Integer = 0
                     For Each dRow As DataRow In dtr
                         If (i = 0) Then
@@ -1053,7 +1045,6 @@ Public Class Theatre_THAjaxRequest
             Dim dt As New DataTable
             Dim objTheaterBLL As New TheaterBLL
             Dim strBuilder As New StringBuilder
-            Dim k As Integer = 0
             Dim dTableParamForRes As New DataTable
             dTableParamForRes = objTheaterBLL.GetParamForResourcesAvailability
 
@@ -1120,7 +1111,6 @@ Public Class Theatre_THAjaxRequest
             Dim dt As New DataTable
             Dim objTheaterBLL As New TheaterBLL
             Dim strBuilder As New StringBuilder
-            Dim k As Integer = 0
             Dim dTableParamForRes As New DataTable
             dTableParamForRes = objTheaterBLL.GetParamForResourcesAvailability
 
@@ -1190,7 +1180,6 @@ Public Class Theatre_THAjaxRequest
             Dim dt As New DataTable
             Dim objTheaterBLL As New TheaterBLL
             Dim strBuilder As New StringBuilder
-            Dim k As Integer = 0
             Dim dTableParamForRes As New DataTable
             dTableParamForRes = objTheaterBLL.GetParamForResourcesAvailability
 
@@ -1267,7 +1256,6 @@ Public Class Theatre_THAjaxRequest
             Dim dt As New DataTable
             Dim objTheaterBLL As New TheaterBLL
             Dim strBuilder As New StringBuilder
-            Dim k As Integer = 0
             Dim dTableParamForRes As New DataTable
             dTableParamForRes = objTheaterBLL.GetParamForResourcesAvailability
 
@@ -1345,7 +1333,6 @@ Public Class Theatre_THAjaxRequest
             Dim dt As New DataTable
             Dim objTheaterBLL As New TheaterBLL
             Dim strBuilder As New StringBuilder
-            Dim k As Integer = 0
             Dim dTableParamForRes As New DataTable
             dTableParamForRes = objTheaterBLL.GetParamForResourcesAvailability
 
@@ -1543,8 +1530,6 @@ Public Class Theatre_THAjaxRequest
         Dim objBase As New HospitalBLL
         Dim tb As New DataTable
         Dim strBuilder As New StringBuilder
-        Dim text As String = ""
-        Dim ActualText As String = ""
         Try
             tb = objBase.GetTaxes(sWord)
             If tb.Rows.Count > 0 Then
