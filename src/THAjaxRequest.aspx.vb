@@ -127,7 +127,7 @@ Public Class Theatre_THAjaxRequest
                     If Not IsDBNull(dRow("SRC_ECLAIMCODE")) Then
                         strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryName('" & ScriptArg(dRow("SRC_DESC").ToString) & "','" & dRow("SR_CODE") & "','" & dRow("SRN_HOURS") & "','" & dRow("SRC_ECLAIMCODE") & "','" & SubType & "','" & ScriptArg(SubTypeName) & "','" & ScriptArg(dRow("SRC_ALIAS").ToString) & "','" & ScriptArg(Ctrl) & "');"">" & (Regex.Replace("(" & dRow("SRC_ECLAIMCODE").ToString + ") " + dRow("SRC_DESC").ToString, Regex.Escape(SearchValue), "<span style='color:red'>" + HighlightText(SearchValue) + "</span>", RegexOptions.IgnoreCase)) & " - <span style='color:#C0C0C1;font-style: italic;'>" & (Regex.Replace(dRow("SRC_ALIAS").ToString, Regex.Escape(SearchValue), "<span style='color:red;'>" + HighlightText(SearchValue) + "</span>")) & "</span></a></li>")
                     Else
-                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryName('" & ScriptArg(dRow("SRC_DESC").ToString) & "','" & dRow("SR_CODE") & "','" & dRow("SRN_HOURS") & "','" & dRow("SRC_ECLAIMCODE") & "','" & SubType & "','" & ScriptArg(SubTypeName) & "','" & ScriptArg(dRow("SRC_ALIAS").ToString) & "','" & ScriptArg(Ctrl) & "');"">" & (Regex.Replace("" & dRow("SRC_DESC").ToString, Regex.Escape(SearchValue), "<span style='color:red'>" + HighlightText(SearchValue) + "</span>", RegexOptions.IgnoreCase)) & " - <span style='color:#C0C0C1;font-style: italic;'>" & (Regex.Replace(dRow("SRC_ALIAS").ToString, Regex.Escape(SearchValue), "<span style='color:red;'>" + HighlightText(SearchValue) + "</span>")) & "</span></a></li>")
+                        strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryName('" & ScriptArg(dRow("SRC_DESC").ToString) & "','" & dRow("SR_CODE") & "','" & dRow("SRN_HOURS") & "','" & dRow("SRC_ECLAIMCODE") & "','" & SubType & "','" & ScriptArg(SubTypeName) & "','" & ScriptArg(dRow("SRC_ALIAS").ToString) & "','" & ScriptArg(Ctrl) & "');"">" & (Regex.Replace(dRow("SRC_DESC").ToString, Regex.Escape(SearchValue), "<span style='color:red'>" + HighlightText(SearchValue) + "</span>", RegexOptions.IgnoreCase)) & " - <span style='color:#C0C0C1;font-style: italic;'>" & (Regex.Replace(dRow("SRC_ALIAS").ToString, Regex.Escape(SearchValue), "<span style='color:red;'>" + HighlightText(SearchValue) + "</span>")) & "</span></a></li>")
                     End If
                 Next
                 strBuilder.AppendLine("</Ul>")
@@ -299,7 +299,7 @@ Public Class Theatre_THAjaxRequest
             If tb.Rows.Count > 0 Then
                 strBuilder.AppendLine("<Ul>")
                 For Each dRow As DataRow In tb.Rows
-                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertRoomCategory('" & ScriptArg(dRow("RCC_DESC").ToString) & "','" & dRow("RC_CODE") & "');"">" & (Regex.Replace(dRow("RCC_DESC").ToString, Regex.Escape(SearchVal), "<span style='color:red'>" + HighlightText(SearchVal.ToString) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
+                    strBuilder.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertRoomCategory('" & ScriptArg(dRow("RCC_DESC").ToString) & "','" & dRow("RC_CODE") & "');"">" & (Regex.Replace(dRow("RCC_DESC").ToString, Regex.Escape(SearchVal), "<span style='color:red'>" + HighlightText(SearchVal) + "</span>", RegexOptions.IgnoreCase)) & "</a></li>")
                 Next
                 strBuilder.AppendLine("</Ul>")
             Else
@@ -1573,7 +1573,7 @@ Public Class Theatre_THAjaxRequest
             For Each row In dt.Rows
                 strbr.Append("<tr class='TableData'>")
                 strbr.Append("<td style='text-align: center;'>")
-                strbr.Append("" & slno & " </td>")
+                strbr.Append(slno & " </td>")
                 strbr.Append("<td style='word-wrap:break-word;' align='left'> " & row("MAJ_DESC") & " " + "<input type='hidden' id='hidTempDesc' name='hidTempDesc' value='" & row("MAJ_DESC") & "'></td>")
                 strbr.Append("<td nowrap style='text-align: center;' > <input type='checkbox' id='chkSelect' /></td>")
                 strbr.Append("</tr>")
