@@ -226,7 +226,7 @@ Public Class Theatre_THAjaxRequest
             Response.Write(ex.Message)
         End Try
     End Sub
-    Private Sub TH_Theatertables(Optional ByVal Searchval As String = "", Optional ByVal tblCode As String = "")
+    Private Sub TH_Theatertables(Optional ByVal Searchval As String = "", Optional ByVal TheatreCode As String = "")
         Dim ObjTheater As New Cylaza.Mediware.CAS.Domain.TheaterBLL
         Dim objDatatable As New DataTable
         Dim objStringBuilder As New StringBuilder
@@ -237,8 +237,8 @@ Public Class Theatre_THAjaxRequest
                 SearchV = Searchval
             End If
             Dim thcode As String = ""
-            If Not IsNothing(tblCode) Then
-                thcode = tblCode
+            If Not IsNothing(TheatreCode) Then
+                thcode = TheatreCode
             End If
             objDatatable = ObjTheater.GetTheatreTableDetails(SearchV, thcode)
 
@@ -1029,11 +1029,11 @@ Public Class Theatre_THAjaxRequest
     End Function
     Private Sub TH_GetApprovalCount()
 
-        Dim tb As String
+        Dim PendingCount As String
         Dim objBase As New Cylaza.Mediware.CAS.Domain.TheaterBLL
-        tb = objBase.GetPendingApprovalRequests
+        PendingCount = objBase.GetPendingApprovalRequests
 
-        Response.Write("&nbsp;(<b>" & tb & "</b>)")
+        Response.Write("&nbsp;(<b>" & PendingCount & "</b>)")
     End Sub
 
 #Region "Theatre Availablity checks"
